@@ -11,7 +11,7 @@ trap 'exit 1' INT TERM
 cp -r "$here/stubs/data" "$run/data"
 # Mono's own web.config registers the tag prefix that Page.vb looks for: leave that to the site's.
 cp -r /etc/mono "$run/mono"
-sed -i '/namespace="System.Web.UI.WebControls" assembly="System.Web.Extensions/d' "$run/mono/4.5/web.config"
+sed -i '/namespace="System.Web.UI.WebControls" /d' "$run/mono/4.5/web.config"
 cat > "$run/nginx.conf" <<CONF
 daemon off;
 user root;

@@ -9,6 +9,6 @@
   <mobile:CheckBox ID="PersistentLogin" runat="server" Text="Remember me" />
   <asp:Button ID="Login" runat="server" Text="Sign In" />
   <asp:ValidationSummary ID="ValidationErrors" runat="server" />
-  <asp:Label ID="Feedback" runat="server" Visible="false" />
+  <asp:Label ID="Feedback" runat="server" Visible="false" EnableViewState="false" />
   <% If iPhoneClient AndAlso CanAddShortcut Then %><p><a href="?AddShortcut=1">Add shortcut</a></p><% End If %>
 </asp:Content>

@@ -8,7 +8,7 @@
   <asp:CompareValidator ID="ChangePasswordConfirmationMustMatch" runat="server" ControlToValidate="Password" ControlToCompare="PasswordConfirmation" ErrorMessage="The passwords do not match." Display="None" />
   <mobile:CheckBox ID="DisabledCheckBox" runat="server" Text="Disabled" />
   <asp:ValidationSummary ID="ValidationErrors" runat="server" />
-  <asp:Label ID="Feedback" runat="server" Visible="false" />
+  <asp:Label ID="Feedback" runat="server" Visible="false" EnableViewState="false" />
   <mobile:ConfirmationDialog ID="ConfirmDeletion" runat="server"><p>Delete this mailbox?</p></mobile:ConfirmationDialog>
 </asp:Content>
 <asp:Content ContentPlaceHolderID="Footer" runat="server">
