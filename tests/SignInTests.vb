@@ -63,7 +63,7 @@ Public Class SignInTests
 
    <Fact>
    Public Sub RememberedLoginSignsInANewSessionUnlessItsTokenIsUnknown()
-      Dim browser As Browser = Site.SignedIn("admin@example.com", "admin1")
+      Dim browser As New Browser(Site.Address)
       browser.Get("Login.aspx")
       browser.Post("Login", "Username", "admin@example.com", "Password", "admin1", "PersistentLogin", "on")
       Dim cookie As String = browser.Cookie("AuthenticationToken")
