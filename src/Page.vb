@@ -54,10 +54,10 @@ Public Class Page
 
          If String.IsNullOrEmpty(sClientIP) Then
             sClientIP = Me.Request.ServerVariables("REMOTE_ADDR")
+         End If
 
-            If (Not (String.IsNullOrEmpty(sClientIP))) Then
-               Session("Country_Code") = Administration.SystemOption.GetCountryCodeByIPAddress(sClientIP)
-            End If
+         If (Not (String.IsNullOrEmpty(sClientIP))) Then
+            Session("Country_Code") = Administration.SystemOption.GetCountryCodeByIPAddress(sClientIP)
          End If
 
          If (Not (String.IsNullOrEmpty(CType(Session("Country_Code"), String)))) Then

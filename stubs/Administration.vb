@@ -124,8 +124,9 @@ Namespace CylaTia.Administration
    End Class
 
    Public Class SystemOption
-      ' The country code of the address in the data's country table, "" when none holds it.
+      ' The country code of the address in the data's country table, "" when none holds it or it is no address.
       Public Shared Function GetCountryCodeByIPAddress(ByVal ip As String) As String
+         If Not Net.IPAddress.TryParse(ip, Nothing) Then Return ""
          Dim address As Long = AddressNumber(ip)
          For Each range As XElement In Data().Elements("Country")
             If AddressNumber(range.@From) <= address AndAlso address <= AddressNumber(range.@To) Then Return range.@Code

@@ -52,6 +52,11 @@ Public Class SignInTests
       Assert.Contains("Authentication failed.", browser.Page)
       Dim audit As String = File.ReadAllText(Path.Combine(Site.DataFolder, "Audit.log"))
       Assert.Contains("example.org" & vbTab & "admin" & vbTab & "5" & vbTab & "2" & vbTab & "WEBADMIN LOGIN-Access from this region is denied. ClientIP=127.0.0.1, Country=ZZ", audit)
+      browser = New Browser(Site.Address)
+      browser.Client.DefaultRequestHeaders.Add("X-Forwarded-For", "127.0.0.1")
+      browser.Get("Login.aspx")
+      browser.Post("Login", "Username", "admin@example.org", "Password", "admin1")
+      Assert.Contains("Authentication failed.", browser.Page)
    End Sub
 
    Private Function WithToken(ByVal cookie As String) As Browser

@@ -70,7 +70,7 @@ End Class
 ' Reads pages and posts their forms back as a browser does, keeping cookies and the current address.
 Public Class Browser
    Public ReadOnly Cookies As New CookieContainer
-   Private ReadOnly Client As HttpClient
+   Public ReadOnly Client As HttpClient
    Public Property Page As String
    Public Property Address As Uri
    Public Property Headers As Headers.HttpContentHeaders
