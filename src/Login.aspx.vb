@@ -87,7 +87,7 @@ Public Class LoginPage
 
                 If ConfigTemplate.Exists AndAlso ProtocolsTemplate.Exists Then
                     _ShortcutPayload = File.ReadAllText(ConfigTemplate.FullName).Replace("{Protocols}", File.ReadAllText(ProtocolsTemplate.FullName).Replace(" protocol=""MobileWebAdmin""", String.Empty))
-                    _ShortcutPayload = _ShortcutPayload.Replace("{MobileWebAdminURL}", Request.Url.ToString().Replace("?AddShortcut=1", String.Empty))
+                    _ShortcutPayload = _ShortcutPayload.Replace("{MobileWebAdminURL}", Request.Url.ToString().Replace("?AddShortcut=1", String.Empty).Replace("&AddShortcut=1", String.Empty))
                     _ShortcutPayload = _ShortcutPayload.Replace("{Postoffice}", "Postoffice")
                     _ShortcutPayload = _ShortcutPayload.Replace("{Mailbox}", "CylaTia Administrator")
                     _ShortcutPayload = _ShortcutPayload.Replace("{DisplayName}", "CylaTia Administrator")
