@@ -57,7 +57,7 @@ Public Class MailboxDetails
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         If Not CreationMode AndAlso Not MailboxExists Then
             Response.Redirect("Mailboxes.aspx")
-        ElseIf Operation = "Del" Then
+        ElseIf Operation = "Del" AndAlso New CylaTia.Features().CanEditMailboxes(AuthenticatedUser.Postoffice, AuthenticatedUser.Rights) Then
             DeleteMailbox()
         Else
             MailboxName.Visible = CreationMode

@@ -72,6 +72,9 @@ Public Class MailboxTests
       Assert.DoesNotContain("$SaveButton", browser.Page)
       Assert.DoesNotContain("DeleteButton", browser.Page)
       Assert.DoesNotContain("$Password", browser.Page)
+      browser.Get("MailboxDetails.aspx?Name=sales&Op=Del")
+      browser.Get("Mailboxes.aspx")
+      Assert.Contains("Name=sales", browser.Page)
    End Sub
 
    <Fact>
