@@ -76,7 +76,7 @@ Public Class MailboxDetails
 
                 If Not IsPostBack Then DisabledCheckBox.Checked = Mailbox.Status <> 1
 
-                ConfirmDeletion.ConfirmButtonDestination = String.Format("?Name={0}&Op=Del", Mailbox.MailboxName)
+                ConfirmDeletion.ConfirmButtonDestination = String.Format("?Name={0}&Op=Del", Server.UrlEncode(Mailbox.MailboxName))
             End If
         End If
 

@@ -2,7 +2,7 @@
 <asp:Content ContentPlaceHolderID="Content" runat="server">
   <asp:ListView ID="MailboxesList" runat="server" DataSourceID="MailboxesSource">
     <LayoutTemplate><ul><asp:PlaceHolder ID="itemPlaceholder" runat="server" /></ul></LayoutTemplate>
-    <ItemTemplate><li><a href='MailboxDetails.aspx?Name=<%# Eval("MailboxName") %>'><%# Eval("MailboxName") %></a></li></ItemTemplate>
+    <ItemTemplate><li><a href='MailboxDetails.aspx?Name=<%# Server.UrlEncode(Eval("MailboxName")) %>'><%# Eval("MailboxName") %></a></li></ItemTemplate>
   </asp:ListView>
   <asp:ObjectDataSource ID="MailboxesSource" runat="server" TypeName="CylaTia.Clients.WebAdmin.Mobile.MailboxesDataSource" SelectMethod="GetItems">
     <SelectParameters><asp:SessionParameter Name="PostofficeName" SessionField="UserPostofficeName" /></SelectParameters>
