@@ -55,9 +55,13 @@ Public Class MailboxDetails
 
 #Region " Page load handler "
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        Dim CanEdit As Boolean
+        Dim Features As New CylaTia.Features()
+        CanEdit = Features.CanEditMailboxes(AuthenticatedUser.Postoffice, AuthenticatedUser.Rights)
+
         If Not CreationMode AndAlso Not MailboxExists Then
             Response.Redirect("Mailboxes.aspx")
-        ElseIf Operation = "Del" AndAlso New CylaTia.Features().CanEditMailboxes(AuthenticatedUser.Postoffice, AuthenticatedUser.Rights) Then
+        ElseIf Operation = "Del" AndAlso CanEdit Then
             DeleteMailbox()
         Else
             MailboxName.Visible = CreationMode
@@ -79,10 +83,6 @@ Public Class MailboxDetails
                 ConfirmDeletion.ConfirmButtonDestination = String.Format("?Name={0}&Op=Del", Server.UrlEncode(Mailbox.MailboxName))
             End If
         End If
-
-        Dim CanEdit As Boolean
-        Dim Features As New CylaTia.Features()
-        CanEdit = Features.CanEditMailboxes(AuthenticatedUser.Postoffice, AuthenticatedUser.Rights)
 
         EditMailboxButtons.Visible = EditMailboxButtons.Visible AndAlso CanEdit
         DeleteMailboxButton.Visible = DeleteMailboxButton.Visible AndAlso CanEdit
