@@ -126,7 +126,6 @@ Namespace CylaTia.Administration
    Public Class SystemOption
       ' The country code of the address in the data's country table, "" when none holds it or it is no address.
       Public Shared Function GetCountryCodeByIPAddress(ByVal ip As String) As String
-         If Not Net.IPAddress.TryParse(ip, Nothing) Then Return ""
          Dim address As Long = AddressNumber(ip)
          For Each range As XElement In Data().Elements("Country")
             If AddressNumber(range.@From) <= address AndAlso address <= AddressNumber(range.@To) Then Return range.@Code
@@ -134,9 +133,12 @@ Namespace CylaTia.Administration
          Return ""
       End Function
 
+      ' The address as one number, -1 (in no range) when the text is no address.
       Private Shared Function AddressNumber(ByVal ip As String) As Long
+         Dim parsed As Net.IPAddress = Nothing
+         If Not Net.IPAddress.TryParse(ip, parsed) Then Return -1
          Dim number As Long = 0
-         For Each part As Byte In Net.IPAddress.Parse(ip).MapToIPv4().GetAddressBytes()
+         For Each part As Byte In parsed.MapToIPv4().GetAddressBytes()
             number = number * 256 + part
          Next
          Return number
