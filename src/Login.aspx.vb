@@ -83,7 +83,6 @@ Public Class LoginPage
                 Dim Directory As New DirectoryInfo(String.Format("{0}\iPhoneConfig\Templates", CylaTia.Administration.modConfig.GetMailConfigDirectory("")))
                 Dim ConfigTemplate As New FileInfo(String.Format("{0}\doc.txt", Directory.FullName))
                 Dim ProtocolsTemplate As New FileInfo(String.Format("{0}\Admin\MobileWebAdmin\template.txt", Directory.FullName))
-                Dim ProtocolPayload As String = String.Empty
 
                 If ConfigTemplate.Exists AndAlso ProtocolsTemplate.Exists Then
                     _ShortcutPayload = File.ReadAllText(ConfigTemplate.FullName).Replace("{Protocols}", File.ReadAllText(ProtocolsTemplate.FullName).Replace(" protocol=""MobileWebAdmin""", String.Empty))

@@ -108,7 +108,6 @@ Public Class MailboxDetails
 
             If CreationMode Then
                 'Add mailbox flow
-                Dim Features As New CylaTia.Features()
                 Dim Quota As Int32 = CylaTia.Features.MaxMailboxSize(AuthenticatedUser.Postoffice)
                 Dim LimitedQuota As Boolean = Quota <> -1  'Unlimited quota flag
 
