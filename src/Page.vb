@@ -83,7 +83,7 @@ Public Class Page
          Me.AuthenticatedUser.Credentials.Password = Login.Password
          Me.AuthenticatedUser.Postoffice = Login.Account
          Me.AuthenticatedUser.Mailbox = sMailbox
-         Me.AuthenticatedUser.Enabled = CType(Login.Status = 1, Boolean)
+         Me.AuthenticatedUser.Enabled = (Login.Status = 1)
          Me.AuthenticatedUser.Rights = Login.Rights
 
          _result = AuthResult.Authenticated
@@ -136,7 +136,7 @@ Public Class Page
 
    Protected ReadOnly Property LoginPersistenceRequested() As Boolean
       Get
-         Return CType(Me.Request.Item("PersistentLogin") = "on", Boolean)
+         Return Me.Request.Item("PersistentLogin") = "on"
       End Get
    End Property
 
