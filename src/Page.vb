@@ -326,11 +326,11 @@ Public Class Page
    End Property
 
    Private Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-      Dim _security As System.Web.Configuration.PagesSection = TryCast(System.Web.Configuration.WebConfigurationManager.GetSection("system.web/pages"), System.Web.Configuration.PagesSection)
+      Dim _pagesSection As System.Web.Configuration.PagesSection = TryCast(System.Web.Configuration.WebConfigurationManager.GetSection("system.web/pages"), System.Web.Configuration.PagesSection)
       Dim _wasFound As New Dictionary(Of String, Boolean)
       _wasFound.Add("System.Web.UI.WebControls", False)
-      If _security IsNot Nothing Then
-         For Each _tagprefix As System.Web.Configuration.TagPrefixInfo In _security.Controls
+      If _pagesSection IsNot Nothing Then
+         For Each _tagprefix As System.Web.Configuration.TagPrefixInfo In _pagesSection.Controls
             If _wasFound.ContainsKey(_tagprefix.Namespace) Then
                _wasFound.Item(_tagprefix.Namespace) = True
             End If
