@@ -321,7 +321,7 @@ Public Class Page
          _userMailbox.Postoffice = Me.AuthenticatedUser.Postoffice
          _userMailbox.MailboxName = Me.AuthenticatedUser.Mailbox
          _userMailbox.SetTimeZone(_tz)
-         Session.Item("offset") = _userMailbox.GetGMTAdjustment(_tz)
+         Session.Item("Offset") = _userMailbox.GetGMTAdjustment(_tz)
       End Set
    End Property
 
