@@ -38,7 +38,7 @@ Public Class LoginPage
     Private Sub Login_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Login.Click
         If Page.IsValid Then
             Select Case Authenticate(Username.Text, Password.Text, Key.Text)
-                Case Administration.Login.AuthResult.OK
+                Case Administration.Login.AuthResult.Authenticated
 
                     If PersistentLogin.Checked Then
                         PersistLogin(Username.Text, AuthenticatedUser.Postoffice, AuthenticatedUser.Mailbox)
@@ -48,7 +48,7 @@ Public Class LoginPage
 
                     Response.Redirect("Default.aspx")
 
-                Case Administration.Login.AuthResult.KeyRequired
+                Case Administration.Login.AuthResult.TwoFactorCredentialsRequired
                     Key.Visible = True
                     KeyIsRequired.Enabled = True
 

@@ -10,9 +10,7 @@ Namespace CylaTia.Administration
       Public Enum AuthResult
          InvalidCredentials = 0
          Authenticated = 1
-         OK = 1
          TwoFactorCredentialsRequired = 2
-         KeyRequired = 2
       End Enum
 
       Public Property UserName As String
