@@ -1,6 +1,6 @@
 Imports Xunit
 
-' Jobs 8 to 12: the mailbox list, creating a mailbox, its details, its password and its deletion.
+' The mailbox list, creating a mailbox, its details, its password and its deletion.
 <Collection("Site")>
 Public Class MailboxTests
    Private ReadOnly Site As Site

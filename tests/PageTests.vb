@@ -1,6 +1,6 @@
 Imports Xunit
 
-' Jobs 13 to 15: system messages, the iPhone shortcut and the menus by rights.
+' System messages, the iPhone shortcut and the menus by rights.
 <Collection("Site")>
 Public Class PageTests
    Private ReadOnly Site As Site

@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Net
 Imports Xunit
 
-' Jobs 1 to 7 and 16: sign-in, two-factor key, region rule, remember me, credentials in the
+' Sign-in, two-factor key, region rule, remember me, credentials in the
 ' request, log out, the home page and the configuration check.
 <Collection("Site")>
 Public Class SignInTests
